@@ -1,0 +1,329 @@
+''' <summary>
+''' Holds the results of the most recent calls; each method overwrites only its own output fields.
+''' </summary>
+Public Class Wave
+
+
+    Public k As Double
+    Public L, C, Cg As Double
+    Public k3 As Double
+    Public L3, C3, Cg3 As Double
+    Public kd, H3 As Double
+    Public d, H, T As Double 'd水深, H波の高さ, T波の周期
+    Public ep As Double '水面のｚ軸座標
+    Public time As Double '時間
+    Public retZ As Integer '高さｚの座標を求める戻り値
+    Public x As Integer 'X座標
+    Public retPos As Point 'Positionの格納用
+
+    Public pt As Point
+    Public Vector As Point
+
+    Public Cpt As Point
+    Public Ipos As Point
+
+
+    Public Sub New()
+
+    End Sub
+
+    ''' <summary>
+    ''' Solves kd*tanh(kd) = h0 for kd. Example: d=10, T=8 gives h0≈0.629, kd≈0.887, L≈70.8, C≈8.85.
+    ''' d and T must be positive: with d=0 the loop divides by sinh(0) and gives NaN.
+    ''' </summary>
+    Public Sub Newton(ByVal d As Double, T As Double)
+        Dim pi As Double = 2.0 * Math.PI '2πの計算
+        Dim aは0に近づく As Double
+        Dim f As Double
+        Dim II As Integer
+        Dim h0 As Double
+        Dim D1 As Double '1階
+        Dim D0 As Double '0階
+        Dim h As Double
+        Dim du As Double
+        Dim エラ As Double
+        Dim sigma As Double
+        Dim hantei As Double
+
+        ' II is the deep-water threshold for h0, not an iteration cap; the loops stop only on
+        ' convergence.
+        II = 100
+        hantei = 1
+        エラ = 0.00001
+
+        h0 = pi * d / (9.8 * T * T / pi) '求めるパラメータの置き換え
+
+        du = 10.0
+
+        f = 0.0
+
+        ' Above 100, tanh(kd) is 1 to double precision, so kd equals h0 and no loop runs.
+        If h0 > II Then
+            f = h0
+        ElseIf h0 < hantei Then
+            aは0に近づく = Math.Sqrt(d) '初期設定
+            ' 近似式が成り立つときのループ
+            While (Math.Abs(du) > エラ) 'ニュートン法　工業数学公式集 Ｐ55
+                D0 = (Math.Exp(aは0に近づく) - Math.Exp(0.0 - aは0に近づく)) / 2.0 '0階微分（写像）
+                D1 = (Math.Exp(aは0に近づく) + Math.Exp(0.0 - aは0に近づく)) / 2.0 / D0 '1階微分（写像）
+                ' Newton step for a - h0*coth(a) = 0, using the derivative 1 + h0*(coth² - 1).
+                f = aは0に近づく - (aは0に近づく - h0 * D1) / (1.0 + h0 * (D1 * D1 - 1.0)) 'f(k)=y=zero
+                ' Relative change; the loop ends once it is 1e-5 or less.
+                du = 1.0 - f / aは0に近づく       'f(k+1)
+                aは0に近づく = f      'k=k+1
+            End While
+        Else
+            ' Same iteration as the branch above, started from h0.
+            aは0に近づく = h0 '初期設定
+            While (Math.Abs(du) > エラ) 'ニュートン法　工業数学公式集 Ｐ55
+                D0 = (Math.Exp(aは0に近づく) - Math.Exp(0.0 - aは0に近づく)) / 2.0 '0階微分（写像）
+                D1 = (Math.Exp(aは0に近づく) + Math.Exp(0.0 - aは0に近づく)) / 2.0 / D0 '1階微分（写像）
+                f = aは0に近づく - (aは0に近づく - h0 * D1) / (1.0 + h0 * (D1 * D1 - 1.0)) 'f(k)=y=zero
+                du = 1.0 - f / aは0に近づく       'f(k+1)
+                aは0に近づく = f      'k=k+1
+            End While
+        End If
+        h = f
+        Me.L = pi * d / h
+        Me.C = pi * d / T / h
+        sigma = Math.Sinh(2.0 * h)
+        ' Cg = C/2*(1 + 2kd/sinh(2kd)), which tends to C/2 in deep water and to C in shallow
+        ' water.
+        Me.Cg = Me.C / 2.0 * (1.0 + 2.0 * h / sigma)
+        Me.k = h / d
+        Me.kd = h
+
+    End Sub
+
+
+    ''' <summary>
+    ''' Closed-form higher-order corrections with amplitude a = H/2; no iteration. Divides by powers
+    ''' of sinh(kd), so kd must be nonzero. c0 is the base group speed.
+    ''' </summary>
+    Public Sub Newton3(ByVal H As Double, T As Double, ByVal kd As Double, ByVal k As Double, ByVal c0 As Double)
+
+        Dim CCC As Double
+        Dim DDD As Double
+        Dim EEE As Double
+        Dim FFF As Double
+        Dim GGG As Double
+        Dim HHH As Double
+        Dim III As Double
+        Dim JJJ As Double
+        Dim pi As Double = 2.0 * Math.PI '2πの計算
+        Dim a As Double = H / 2.0
+
+        CCC = Math.Sinh(2.0 * kd)
+        DDD = Math.Cosh(4.0 * kd)
+        EEE = Math.Cosh(kd)
+        FFF = Math.Sinh(kd)
+        GGG = Math.Tanh(kd)
+        HHH = 1 + 2.0 * kd / CCC
+        III = 5.0 * (8.0 * Math.Pow(EEE, 4.0) - 8.0 * Math.Pow(EEE, 2.0) + 9.0)
+        JJJ = 6.0 * kd / CCC * (8.0 * Math.Pow(EEE, 4.0) + 16.0 * Math.Pow(EEE, 2.0) - 3.0)
+
+
+        C3 = Math.Sqrt((1.0 + Math.Pow(k * a, 2.0) * (DDD + 8.0) / Math.Pow(EEE, 4.0)) * 9.8 / k * GGG)
+        Cg3 = c0 / 2.0 * (HHH + Math.Pow(k * a, 2.0) / 32.0 / Math.Pow(FFF, 4.0) * (III - JJJ))
+        k3 = k
+        L3 = 9.81 * T * T / pi * GGG * (1.0 + Math.Pow(k * a, 2.0) * (DDD + 8.0) / 8.0 / Math.Pow(FFF, 4.0))
+        H3 = H * (1 + Math.Pow(a, 2.0) * Math.Pow(k, 2.0) * 3.0 / 16.0 * (8.0 * Math.Pow(EEE, 6.0) + 1.0) / Math.Pow(FFF, 6.0))
+
+    End Sub
+
+
+    Public Sub GetZ(ByVal H As Double, T As Double, ByVal time As Double, ByVal x As Integer, ratioH As Double, ratioV As Double, ByVal kd As Double, ByVal k As Double, ByVal ep As Double)
+        Dim f As Double
+        Dim w As Double = 2.0 * Math.PI / T
+        ' x is an Integer, so the scaled position is rounded to a whole number before the phase is
+        ' formed.
+        x = x * ratioH
+        Dim a As Double '波の高さ／２
+        Dim ka As Double
+        Dim kaka As Double 'ka*ka
+
+        Dim theta As Double
+        Dim theta1 As Double
+        Dim theta2 As Double
+        Dim theta3 As Double
+        Dim sinhkd As Double
+        Dim coskd As Double
+        Dim cosh2kd As Double
+        Dim b1 As Double
+        Dim b2 As Double
+        Dim b3 As Double
+        Dim wt As Double
+
+
+        a = H / 2.0
+        ka = k * x
+        wt = 2.0 * Math.PI / T * time
+        theta = ka - wt
+        Dim ka1 As Double = 1.0
+        ' ka is reused here as k*a/2, the steepness factor of the higher harmonics.
+        ka = k * a / 2.0
+        kaka = Math.Pow((k * a / 2.0), 2)
+
+        theta1 = 1.0 * theta
+        theta2 = 2.0 * theta
+        theta3 = 3.0 * theta
+
+        sinhkd = Math.Sinh(kd)
+        coskd = Math.Cosh(kd)
+        cosh2kd = Math.Cosh(2.0 * kd)
+        b1 = 1.0
+        b2 = coskd * (cosh2kd + 2.0) / 2.0 / Math.Pow(sinhkd, 3.0)
+        b3 = 3.0 / 16.0 * (8.0 * Math.Pow(coskd, 6.0) + 1.0) / Math.Pow(sinhkd, 6)
+
+        'waveHeight
+        f = 0.0
+        ' Elevation is a*cos θ + a*(ka/2)*b2*cos 2θ + a*(ka/2)²*b3*cos 3θ; steeper waves get
+        ' sharper crests and flatter troughs.
+        f += a * (ka1) * (b1) * Math.Cos(theta1)
+        f += a * ka * (b2) * Math.Cos(theta2)
+        f += a * kaka * (b3) * Math.Cos(theta3)
+
+        ' Rounded to an Integer on assignment, so small elevations after scaling read as 0.
+        retZ = f * ratioV
+
+    End Sub
+
+    ''' <summary>
+    ''' Xは任意のｘ座標でおねがいします、Zはパーティクルのｚ座標、DirectionHeight=kd="k*d"、Directionlength=k="2π/L"
+    ''' </summary>
+    Public Sub GetVector(ByVal T As Double, ByVal H As Double, ByVal time As Double, ByVal x As Double, ByVal z As Double, ByVal kd As Double, ByVal k As Double, ByVal C3 As Double)
+
+        Dim f As Double
+        Dim g As Double
+        Dim a As Double = H / 2.0
+        Dim ka As Double
+        Dim wt As Double
+        Dim du1 As Double
+        Dim du2 As Double
+        Dim du3 As Double
+        Dim theta As Double
+        Dim theta1, theta2, theta3 As Double
+        Dim ccc As Integer
+        Dim sss As Integer
+
+        ' z is measured from the still water level, so ka + kd equals k*(z + d); z = -d is the
+        ' bottom.
+        ka = k * z
+        Dim kx As Double = k * x
+        wt = 2.0 * Math.PI / T * time
+
+        du1 = Math.Cosh(ka + kd)
+        du2 = Math.Cosh(2.0 * (ka + kd))
+        du3 = Math.Cosh(3.0 * (ka + kd))
+
+        Dim du4 As Double = Math.Sinh(ka + kd)
+        Dim du5 As Double = Math.Sinh(2.0 * (ka + kd))
+        Dim du6 As Double = Math.Sinh(3.0 * (ka + kd))
+        Dim du7 As Double = Math.Sinh(kd)
+        Dim du8 As Double = Math.Cosh(kd)
+        Dim du9 As Double = Math.Cosh(2.0 * kd)
+        Dim du10 As Double = Math.Cosh(4.0 * kd)
+        Dim du11 As Double = Math.Tanh(kd)
+
+        theta = kx - wt
+        theta1 = 1.0 * theta
+        theta2 = 2.0 * theta
+        theta3 = 3.0 * theta
+
+
+        Dim az As Double = k * a / du7
+        Dim aaz As Double = Math.Pow(k * a, 2) * 3.0 / 4 / Math.Pow(du7, 4)
+        Dim aaaz As Double = Math.Pow(k * a, 3) * 3.0 / 64 * (11.0 - 2.0 * du9) / Math.Pow(du7, 7)
+
+        f = 0.0
+        f += (az) * du1 * Math.Cos(theta1)
+        f += aaz * du2 * Math.Cos(theta2)
+        f += aaaz * du3 * Math.Cos(theta3)
+
+        g = 0.0
+        g = g + az * du4 * Math.Sin(theta1) + aaz * du5 * Math.Sin(theta2) + aaaz * du6 * Math.Sin(theta3)
+
+        ' f and g are made dimensional by C3 and rounded into an Integer Point; call Newton3 first
+        ' so that C3 is set.
+        ccc = f * C3
+        sss = g * C3
+
+        Vector.X = ccc
+        Vector.Y = sss
+
+    End Sub
+
+    Public Sub GetOvalTrace(ByVal T As Double, ByVal H As Double, ByVal time As Double, ByVal x As Double, ByVal z As Double, ByVal kd As Double, ByVal k As Double, ByVal C3 As Double)
+
+        Dim a As Double = H / 2.0
+        Dim ka As Double
+        Dim wt As Double
+        Dim du1 As Double
+        Dim du2 As Double
+        Dim du3 As Double
+        Dim theta As Double
+        Dim theta1, theta2, theta3 As Double
+        Dim ccc As Integer
+        Dim sss As Integer
+        Dim ssscos As Double
+        Dim sssThe2cos2 As Double
+
+        ka = k * z
+        Dim kx As Double = k * x
+        wt = 2.0 * Math.PI / T * time
+
+        du1 = Math.Cosh(ka + kd)
+        du2 = Math.Cosh(2.0 * (ka + kd))
+        du3 = Math.Cosh(3.0 * (ka + kd))
+
+        Dim du4 As Double = Math.Sinh(ka + kd)
+        Dim du5 As Double = Math.Sinh(2.0 * (ka + kd))
+        Dim du6 As Double = Math.Sinh(3.0 * (ka + kd))
+        Dim du7 As Double = Math.Sinh(kd)
+        Dim du8 As Double = Math.Cosh(kd)
+        Dim du9 As Double = Math.Cosh(2.0 * kd)
+
+        theta = kx - wt
+        theta1 = 1.0 * theta
+        theta2 = 2.0 * theta
+        theta3 = 3.0 * theta
+
+
+        Dim aa As Double = k * a / du7
+        Dim aaa As Double = Math.Pow(k * a, 2) * 3.0 / 4 / Math.Pow(du7, 4)
+        Dim aaaa As Double = Math.Pow(k * a, 3) * 3.0 / 64 * (11.0 - 2.0 * du9) / Math.Pow(du7, 7)
+        Dim bbb As Double = aa * (1.0 - 1.0 / 8.0 * aa * aa) * du1
+        Dim ccc1 As Double = aa / 8.0 * (3.0 * aa * aa + 10.0 * aaa) * du3
+        Dim ddd As Double = -(bbb + ccc1) * Math.Sin(theta1)
+        Dim fff As Double = -1.0 / 2.0 * (-1.0 / 2.0 * aa * aaa + aaa * du2) * Math.Sin(theta2)
+        Dim eee2 As Double = aa / 4.0 * (aa * aa - 5.0 * aaa) * du1
+        Dim ggg As Double = aaaa * du3
+        Dim hhh As Double = -1.0 / 3.0 * (eee2 + ggg) * Math.Sin(theta3)
+        ' Term proportional to time: the position keeps moving forward over time, so the orbit
+        ' does not close.
+        Dim iii As Double = k * C3 / 2.0 * aa * aa * du2 * (1.0 - aa * du1 * Math.Cos(theta1)) * time
+        Dim cccSum As Double = ddd + fff + hhh + iii
+        ' Dividing by k turns the phase-scaled sum back into a length; the result is then rounded
+        ' to an Integer.
+        ccc = cccSum / k
+
+
+        ssscos = aa * (1.0 - 3.0 / 8.0 * aa * aa) * du4
+        sssThe2cos2 = aa / 8.0 * (aa * aa + 6.0 * aaa) * du6
+        Dim sssSum As Double = (ssscos + sssThe2cos2) * Math.Cos(theta1)
+
+        Dim jjj As Double = 1.0 / 2.0 * aaa * du5 * Math.Cos(theta2)
+        Dim mmm As Double = -3.0 / 4.0 * aa * aaa * du4
+        Dim lll As Double = aaaa * du6
+        Dim nnn As Double = 1.0 / 3.0 * (mmm + lll) * Math.Sin(theta3)
+        Dim ooo As Double = k * C3 / 2.0 * Math.Pow(aa, 3.0) * du4 * du2 * Math.Sin(theta1) * time
+        sssSum = sssSum + jjj + nnn + ooo
+        sss = sssSum / k
+
+
+        Cpt.X = ccc
+        Cpt.Y = sss
+
+    End Sub
+
+End Class
