@@ -98,7 +98,7 @@ Public Class Wave
 
     ''' <summary>
     ''' Closed-form higher-order corrections with amplitude a = H/2; no iteration. Divides by powers
-    ''' of sinh(kd), so kd must be nonzero. c0 is the base group speed.
+    ''' of sinh(kd), so kd must be nonzero. c0 is the base phase speed.
     ''' </summary>
     Public Sub Newton3(ByVal H As Double, T As Double, ByVal kd As Double, ByVal k As Double, ByVal c0 As Double)
 
