@@ -123,7 +123,7 @@ Public Class Wave
         JJJ = 6.0 * kd / CCC * (8.0 * Math.Pow(EEE, 4.0) + 16.0 * Math.Pow(EEE, 2.0) - 3.0)
 
 
-        C3 = Math.Sqrt((1.0 + Math.Pow(k * a, 2.0) * (DDD + 8.0) / Math.Pow(EEE, 4.0)) * 9.8 / k * GGG)
+        C3 = Math.Sqrt((1.0 + Math.Pow(k * a, 2.0) * (DDD + 8.0) / 8.0 / Math.Pow(FFF, 4.0)) * 9.8 / k * GGG)
         Cg3 = c0 / 2.0 * (HHH + Math.Pow(k * a, 2.0) / 32.0 / Math.Pow(FFF, 4.0) * (III - JJJ))
         k3 = k
         L3 = 9.81 * T * T / pi * GGG * (1.0 + Math.Pow(k * a, 2.0) * (DDD + 8.0) / 8.0 / Math.Pow(FFF, 4.0))

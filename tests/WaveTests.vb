@@ -28,6 +28,11 @@ Public Class WaveTests
         Assert.True(w.H3 > 4.0)
         Assert.True(w.Cg3 > w.Cg)
         Assert.Equal(w.k, w.k3)
+
+        ' In deep water the Stokes celerity is sqrt(g/k*(1 + (ka)^2)).
+        w.Newton(2000.0, 8.0)
+        w.Newton3(4.0, 8.0, w.kd, w.k, w.C)
+        Assert.Equal(Math.Sqrt(9.8 / w.k * (1.0 + (w.k * 2.0) ^ 2)), w.C3, 1.0E-09)
     End Sub
 
     <Fact>
