@@ -32,60 +32,59 @@ Public Class Wave
     ''' d and T must be positive: with d=0 the loop divides by sinh(0) and gives NaN.
     ''' </summary>
     Public Sub Newton(ByVal d As Double, T As Double)
-        Dim pi As Double = 2.0 * Math.PI '2πの計算
-        Dim aは0に近づく As Double
+        Dim twoPi As Double = 2.0 * Math.PI '2πの計算
+        Dim guess As Double
         Dim f As Double
-        Dim II As Integer
+        Dim deepLimit As Integer
         Dim h0 As Double
         Dim D1 As Double '1階
         Dim D0 As Double '0階
         Dim h As Double
         Dim du As Double
-        Dim エラ As Double
+        Dim tolerance As Double
         Dim sigma As Double
-        Dim hantei As Double
+        Dim shallowLimit As Double
 
-        ' II is the deep-water threshold for h0, not an iteration cap; the loops stop only on
-        ' convergence.
-        II = 100
-        hantei = 1
-        エラ = 0.00001
+        ' deepLimit and shallowLimit pick the branch by h0; the loops stop only on convergence.
+        deepLimit = 100
+        shallowLimit = 1
+        tolerance = 0.00001
 
-        h0 = pi * d / (9.8 * T * T / pi) '求めるパラメータの置き換え
+        h0 = twoPi * d / (9.8 * T * T / twoPi) '求めるパラメータの置き換え
 
         du = 10.0
 
         f = 0.0
 
         ' Above 100, tanh(kd) is 1 to double precision, so kd equals h0 and no loop runs.
-        If h0 > II Then
+        If h0 > deepLimit Then
             f = h0
-        ElseIf h0 < hantei Then
-            aは0に近づく = Math.Sqrt(d) '初期設定
+        ElseIf h0 < shallowLimit Then
+            guess = Math.Sqrt(d) '初期設定
             ' 近似式が成り立つときのループ
-            While (Math.Abs(du) > エラ) 'ニュートン法　工業数学公式集 Ｐ55
-                D0 = (Math.Exp(aは0に近づく) - Math.Exp(0.0 - aは0に近づく)) / 2.0 '0階微分（写像）
-                D1 = (Math.Exp(aは0に近づく) + Math.Exp(0.0 - aは0に近づく)) / 2.0 / D0 '1階微分（写像）
+            While (Math.Abs(du) > tolerance) 'ニュートン法　工業数学公式集 Ｐ55
+                D0 = (Math.Exp(guess) - Math.Exp(-guess)) / 2.0 '0階微分（写像）
+                D1 = (Math.Exp(guess) + Math.Exp(-guess)) / 2.0 / D0 '1階微分（写像）
                 ' Newton step for a - h0*coth(a) = 0, using the derivative 1 + h0*(coth² - 1).
-                f = aは0に近づく - (aは0に近づく - h0 * D1) / (1.0 + h0 * (D1 * D1 - 1.0)) 'f(k)=y=zero
+                f = guess - (guess - h0 * D1) / (1.0 + h0 * (D1 * D1 - 1.0)) 'f(k)=y=zero
                 ' Relative change; the loop ends once it is 1e-5 or less.
-                du = 1.0 - f / aは0に近づく       'f(k+1)
-                aは0に近づく = f      'k=k+1
+                du = 1.0 - f / guess       'f(k+1)
+                guess = f      'k=k+1
             End While
         Else
             ' Same iteration as the branch above, started from h0.
-            aは0に近づく = h0 '初期設定
-            While (Math.Abs(du) > エラ) 'ニュートン法　工業数学公式集 Ｐ55
-                D0 = (Math.Exp(aは0に近づく) - Math.Exp(0.0 - aは0に近づく)) / 2.0 '0階微分（写像）
-                D1 = (Math.Exp(aは0に近づく) + Math.Exp(0.0 - aは0に近づく)) / 2.0 / D0 '1階微分（写像）
-                f = aは0に近づく - (aは0に近づく - h0 * D1) / (1.0 + h0 * (D1 * D1 - 1.0)) 'f(k)=y=zero
-                du = 1.0 - f / aは0に近づく       'f(k+1)
-                aは0に近づく = f      'k=k+1
+            guess = h0 '初期設定
+            While (Math.Abs(du) > tolerance) 'ニュートン法　工業数学公式集 Ｐ55
+                D0 = (Math.Exp(guess) - Math.Exp(-guess)) / 2.0 '0階微分（写像）
+                D1 = (Math.Exp(guess) + Math.Exp(-guess)) / 2.0 / D0 '1階微分（写像）
+                f = guess - (guess - h0 * D1) / (1.0 + h0 * (D1 * D1 - 1.0)) 'f(k)=y=zero
+                du = 1.0 - f / guess       'f(k+1)
+                guess = f      'k=k+1
             End While
         End If
         h = f
-        Me.L = pi * d / h
-        Me.C = pi * d / T / h
+        Me.L = twoPi * d / h
+        Me.C = twoPi * d / T / h
         sigma = Math.Sinh(2.0 * h)
         ' Cg = C/2*(1 + 2kd/sinh(2kd)), which tends to C/2 in deep water and to C in shallow
         ' water.
