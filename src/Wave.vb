@@ -101,32 +101,32 @@ Public Class Wave
     ''' </summary>
     Public Sub Newton3(ByVal H As Double, T As Double, ByVal kd As Double, ByVal k As Double, ByVal c0 As Double)
 
-        Dim CCC As Double
-        Dim DDD As Double
-        Dim EEE As Double
-        Dim FFF As Double
-        Dim GGG As Double
-        Dim HHH As Double
-        Dim III As Double
-        Dim JJJ As Double
-        Dim pi As Double = 2.0 * Math.PI '2πの計算
+        Dim sinh2kd As Double
+        Dim cosh4kd As Double
+        Dim coshkd As Double
+        Dim sinhkd As Double
+        Dim tanhkd As Double
+        Dim groupFactor As Double
+        Dim cgCoshTerm As Double
+        Dim cgKdTerm As Double
+        Dim twoPi As Double = 2.0 * Math.PI '2πの計算
         Dim a As Double = H / 2.0
 
-        CCC = Math.Sinh(2.0 * kd)
-        DDD = Math.Cosh(4.0 * kd)
-        EEE = Math.Cosh(kd)
-        FFF = Math.Sinh(kd)
-        GGG = Math.Tanh(kd)
-        HHH = 1 + 2.0 * kd / CCC
-        III = 5.0 * (8.0 * Math.Pow(EEE, 4.0) - 8.0 * Math.Pow(EEE, 2.0) + 9.0)
-        JJJ = 6.0 * kd / CCC * (8.0 * Math.Pow(EEE, 4.0) + 16.0 * Math.Pow(EEE, 2.0) - 3.0)
+        sinh2kd = Math.Sinh(2.0 * kd)
+        cosh4kd = Math.Cosh(4.0 * kd)
+        coshkd = Math.Cosh(kd)
+        sinhkd = Math.Sinh(kd)
+        tanhkd = Math.Tanh(kd)
+        groupFactor = 1 + 2.0 * kd / sinh2kd
+        cgCoshTerm = 5.0 * (8.0 * Math.Pow(coshkd, 4.0) - 8.0 * Math.Pow(coshkd, 2.0) + 9.0)
+        cgKdTerm = 6.0 * kd / sinh2kd * (8.0 * Math.Pow(coshkd, 4.0) + 16.0 * Math.Pow(coshkd, 2.0) - 3.0)
 
 
-        C3 = Math.Sqrt((1.0 + Math.Pow(k * a, 2.0) * (DDD + 8.0) / 8.0 / Math.Pow(FFF, 4.0)) * 9.8 / k * GGG)
-        Cg3 = c0 / 2.0 * (HHH + Math.Pow(k * a, 2.0) / 32.0 / Math.Pow(FFF, 4.0) * (III - JJJ))
+        C3 = Math.Sqrt((1.0 + Math.Pow(k * a, 2.0) * (cosh4kd + 8.0) / 8.0 / Math.Pow(sinhkd, 4.0)) * 9.8 / k * tanhkd)
+        Cg3 = c0 / 2.0 * (groupFactor + Math.Pow(k * a, 2.0) / 32.0 / Math.Pow(sinhkd, 4.0) * (cgCoshTerm - cgKdTerm))
         k3 = k
-        L3 = 9.81 * T * T / pi * GGG * (1.0 + Math.Pow(k * a, 2.0) * (DDD + 8.0) / 8.0 / Math.Pow(FFF, 4.0))
-        H3 = H * (1 + Math.Pow(a, 2.0) * Math.Pow(k, 2.0) * 3.0 / 16.0 * (8.0 * Math.Pow(EEE, 6.0) + 1.0) / Math.Pow(FFF, 6.0))
+        L3 = 9.81 * T * T / twoPi * tanhkd * (1.0 + Math.Pow(k * a, 2.0) * (cosh4kd + 8.0) / 8.0 / Math.Pow(sinhkd, 4.0))
+        H3 = H * (1 + Math.Pow(a, 2.0) * Math.Pow(k, 2.0) * 3.0 / 16.0 * (8.0 * Math.Pow(coshkd, 6.0) + 1.0) / Math.Pow(sinhkd, 6.0))
 
     End Sub
 
