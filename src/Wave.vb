@@ -138,49 +138,43 @@ Public Class Wave
         ' formed.
         x = x * ratioH
         Dim a As Double '波の高さ／２
-        Dim ka As Double
-        Dim kaka As Double 'ka*ka
+        Dim halfKa As Double
+        Dim halfKaSquared As Double 'halfKa*halfKa
 
         Dim theta As Double
-        Dim theta1 As Double
         Dim theta2 As Double
         Dim theta3 As Double
         Dim sinhkd As Double
-        Dim coskd As Double
+        Dim coshkd As Double
         Dim cosh2kd As Double
-        Dim b1 As Double
         Dim b2 As Double
         Dim b3 As Double
         Dim wt As Double
 
 
         a = H / 2.0
-        ka = k * x
-        wt = 2.0 * Math.PI / T * time
-        theta = ka - wt
-        Dim ka1 As Double = 1.0
-        ' ka is reused here as k*a/2, the steepness factor of the higher harmonics.
-        ka = k * a / 2.0
-        kaka = Math.Pow((k * a / 2.0), 2)
+        wt = w * time
+        theta = k * x - wt
+        ' halfKa is k*a/2, the steepness factor of the higher harmonics.
+        halfKa = k * a / 2.0
+        halfKaSquared = Math.Pow(halfKa, 2)
 
-        theta1 = 1.0 * theta
         theta2 = 2.0 * theta
         theta3 = 3.0 * theta
 
         sinhkd = Math.Sinh(kd)
-        coskd = Math.Cosh(kd)
+        coshkd = Math.Cosh(kd)
         cosh2kd = Math.Cosh(2.0 * kd)
-        b1 = 1.0
-        b2 = coskd * (cosh2kd + 2.0) / 2.0 / Math.Pow(sinhkd, 3.0)
-        b3 = 3.0 / 16.0 * (8.0 * Math.Pow(coskd, 6.0) + 1.0) / Math.Pow(sinhkd, 6)
+        b2 = coshkd * (cosh2kd + 2.0) / 2.0 / Math.Pow(sinhkd, 3.0)
+        b3 = 3.0 / 16.0 * (8.0 * Math.Pow(coshkd, 6.0) + 1.0) / Math.Pow(sinhkd, 6)
 
         'waveHeight
         f = 0.0
         ' Elevation is a*cos θ + a*(ka/2)*b2*cos 2θ + a*(ka/2)²*b3*cos 3θ; steeper waves get
         ' sharper crests and flatter troughs.
-        f += a * (ka1) * (b1) * Math.Cos(theta1)
-        f += a * ka * (b2) * Math.Cos(theta2)
-        f += a * kaka * (b3) * Math.Cos(theta3)
+        f += a * Math.Cos(theta)
+        f += a * halfKa * b2 * Math.Cos(theta2)
+        f += a * halfKaSquared * b3 * Math.Cos(theta3)
 
         ' Rounded to an Integer on assignment, so small elevations after scaling read as 0.
         retZ = f * ratioV
