@@ -189,60 +189,50 @@ Public Class Wave
         Dim f As Double
         Dim g As Double
         Dim a As Double = H / 2.0
-        Dim ka As Double
+        Dim kz As Double
         Dim wt As Double
-        Dim du1 As Double
-        Dim du2 As Double
-        Dim du3 As Double
+        Dim coshKzd As Double
+        Dim cosh2Kzd As Double
+        Dim cosh3Kzd As Double
         Dim theta As Double
-        Dim theta1, theta2, theta3 As Double
-        Dim ccc As Integer
-        Dim sss As Integer
+        Dim theta2, theta3 As Double
 
-        ' z is measured from the still water level, so ka + kd equals k*(z + d); z = -d is the
+        ' z is measured from the still water level, so kz + kd equals k*(z + d); z = -d is the
         ' bottom.
-        ka = k * z
+        kz = k * z
         Dim kx As Double = k * x
         wt = 2.0 * Math.PI / T * time
 
-        du1 = Math.Cosh(ka + kd)
-        du2 = Math.Cosh(2.0 * (ka + kd))
-        du3 = Math.Cosh(3.0 * (ka + kd))
+        coshKzd = Math.Cosh(kz + kd)
+        cosh2Kzd = Math.Cosh(2.0 * (kz + kd))
+        cosh3Kzd = Math.Cosh(3.0 * (kz + kd))
 
-        Dim du4 As Double = Math.Sinh(ka + kd)
-        Dim du5 As Double = Math.Sinh(2.0 * (ka + kd))
-        Dim du6 As Double = Math.Sinh(3.0 * (ka + kd))
-        Dim du7 As Double = Math.Sinh(kd)
-        Dim du8 As Double = Math.Cosh(kd)
-        Dim du9 As Double = Math.Cosh(2.0 * kd)
-        Dim du10 As Double = Math.Cosh(4.0 * kd)
-        Dim du11 As Double = Math.Tanh(kd)
+        Dim sinhKzd As Double = Math.Sinh(kz + kd)
+        Dim sinh2Kzd As Double = Math.Sinh(2.0 * (kz + kd))
+        Dim sinh3Kzd As Double = Math.Sinh(3.0 * (kz + kd))
+        Dim sinhkd As Double = Math.Sinh(kd)
+        Dim cosh2kd As Double = Math.Cosh(2.0 * kd)
 
         theta = kx - wt
-        theta1 = 1.0 * theta
         theta2 = 2.0 * theta
         theta3 = 3.0 * theta
 
 
-        Dim az As Double = k * a / du7
-        Dim aaz As Double = Math.Pow(k * a, 2) * 3.0 / 4 / Math.Pow(du7, 4)
-        Dim aaaz As Double = Math.Pow(k * a, 3) * 3.0 / 64 * (11.0 - 2.0 * du9) / Math.Pow(du7, 7)
+        Dim amp1 As Double = k * a / sinhkd
+        Dim amp2 As Double = Math.Pow(k * a, 2) * 3.0 / 4 / Math.Pow(sinhkd, 4)
+        Dim amp3 As Double = Math.Pow(k * a, 3) * 3.0 / 64 * (11.0 - 2.0 * cosh2kd) / Math.Pow(sinhkd, 7)
 
         f = 0.0
-        f += (az) * du1 * Math.Cos(theta1)
-        f += aaz * du2 * Math.Cos(theta2)
-        f += aaaz * du3 * Math.Cos(theta3)
+        f += amp1 * coshKzd * Math.Cos(theta)
+        f += amp2 * cosh2Kzd * Math.Cos(theta2)
+        f += amp3 * cosh3Kzd * Math.Cos(theta3)
 
-        g = 0.0
-        g = g + az * du4 * Math.Sin(theta1) + aaz * du5 * Math.Sin(theta2) + aaaz * du6 * Math.Sin(theta3)
+        g = amp1 * sinhKzd * Math.Sin(theta) + amp2 * sinh2Kzd * Math.Sin(theta2) + amp3 * sinh3Kzd * Math.Sin(theta3)
 
         ' f and g are made dimensional by C3 and rounded into an Integer Point; call Newton3 first
         ' so that C3 is set.
-        ccc = f * C3
-        sss = g * C3
-
-        Vector.X = ccc
-        Vector.Y = sss
+        Vector.X = f * C3
+        Vector.Y = g * C3
 
     End Sub
 
