@@ -231,81 +231,72 @@ Public Class Wave
 
         ' f and g are made dimensional by C3 and rounded into an Integer Point; call Newton3 first
         ' so that C3 is set.
-        Vector.X = f * C3
-        Vector.Y = g * C3
+        Vector = New Point(f * C3, g * C3)
 
     End Sub
 
     Public Sub GetOvalTrace(ByVal T As Double, ByVal H As Double, ByVal time As Double, ByVal x As Double, ByVal z As Double, ByVal kd As Double, ByVal k As Double, ByVal C3 As Double)
 
         Dim a As Double = H / 2.0
-        Dim ka As Double
+        Dim kz As Double
         Dim wt As Double
-        Dim du1 As Double
-        Dim du2 As Double
-        Dim du3 As Double
+        Dim coshKzd As Double
+        Dim cosh2Kzd As Double
+        Dim cosh3Kzd As Double
         Dim theta As Double
-        Dim theta1, theta2, theta3 As Double
-        Dim ccc As Integer
-        Dim sss As Integer
-        Dim ssscos As Double
-        Dim sssThe2cos2 As Double
+        Dim theta2, theta3 As Double
+        Dim z1a As Double
+        Dim z1b As Double
 
-        ka = k * z
+        kz = k * z
         Dim kx As Double = k * x
         wt = 2.0 * Math.PI / T * time
 
-        du1 = Math.Cosh(ka + kd)
-        du2 = Math.Cosh(2.0 * (ka + kd))
-        du3 = Math.Cosh(3.0 * (ka + kd))
+        coshKzd = Math.Cosh(kz + kd)
+        cosh2Kzd = Math.Cosh(2.0 * (kz + kd))
+        cosh3Kzd = Math.Cosh(3.0 * (kz + kd))
 
-        Dim du4 As Double = Math.Sinh(ka + kd)
-        Dim du5 As Double = Math.Sinh(2.0 * (ka + kd))
-        Dim du6 As Double = Math.Sinh(3.0 * (ka + kd))
-        Dim du7 As Double = Math.Sinh(kd)
-        Dim du8 As Double = Math.Cosh(kd)
-        Dim du9 As Double = Math.Cosh(2.0 * kd)
+        Dim sinhKzd As Double = Math.Sinh(kz + kd)
+        Dim sinh2Kzd As Double = Math.Sinh(2.0 * (kz + kd))
+        Dim sinh3Kzd As Double = Math.Sinh(3.0 * (kz + kd))
+        Dim sinhkd As Double = Math.Sinh(kd)
+        Dim cosh2kd As Double = Math.Cosh(2.0 * kd)
 
         theta = kx - wt
-        theta1 = 1.0 * theta
         theta2 = 2.0 * theta
         theta3 = 3.0 * theta
 
 
-        Dim aa As Double = k * a / du7
-        Dim aaa As Double = Math.Pow(k * a, 2) * 3.0 / 4 / Math.Pow(du7, 4)
-        Dim aaaa As Double = Math.Pow(k * a, 3) * 3.0 / 64 * (11.0 - 2.0 * du9) / Math.Pow(du7, 7)
-        Dim bbb As Double = aa * (1.0 - 1.0 / 8.0 * aa * aa) * du1
-        Dim ccc1 As Double = aa / 8.0 * (3.0 * aa * aa + 10.0 * aaa) * du3
-        Dim ddd As Double = -(bbb + ccc1) * Math.Sin(theta1)
-        Dim fff As Double = -1.0 / 2.0 * (-1.0 / 2.0 * aa * aaa + aaa * du2) * Math.Sin(theta2)
-        Dim eee2 As Double = aa / 4.0 * (aa * aa - 5.0 * aaa) * du1
-        Dim ggg As Double = aaaa * du3
-        Dim hhh As Double = -1.0 / 3.0 * (eee2 + ggg) * Math.Sin(theta3)
+        Dim amp1 As Double = k * a / sinhkd
+        Dim amp2 As Double = Math.Pow(k * a, 2) * 3.0 / 4 / Math.Pow(sinhkd, 4)
+        Dim amp3 As Double = Math.Pow(k * a, 3) * 3.0 / 64 * (11.0 - 2.0 * cosh2kd) / Math.Pow(sinhkd, 7)
+        Dim x1a As Double = amp1 * (1.0 - 1.0 / 8.0 * amp1 * amp1) * coshKzd
+        Dim x1b As Double = amp1 / 8.0 * (3.0 * amp1 * amp1 + 10.0 * amp2) * cosh3Kzd
+        Dim x1 As Double = -(x1a + x1b) * Math.Sin(theta)
+        Dim x2 As Double = -1.0 / 2.0 * (-1.0 / 2.0 * amp1 * amp2 + amp2 * cosh2Kzd) * Math.Sin(theta2)
+        Dim x3a As Double = amp1 / 4.0 * (amp1 * amp1 - 5.0 * amp2) * coshKzd
+        Dim x3b As Double = amp3 * cosh3Kzd
+        Dim x3 As Double = -1.0 / 3.0 * (x3a + x3b) * Math.Sin(theta3)
         ' Term proportional to time: the position keeps moving forward over time, so the orbit
         ' does not close.
-        Dim iii As Double = k * C3 / 2.0 * aa * aa * du2 * (1.0 - aa * du1 * Math.Cos(theta1)) * time
-        Dim cccSum As Double = ddd + fff + hhh + iii
-        ' Dividing by k turns the phase-scaled sum back into a length; the result is then rounded
-        ' to an Integer.
-        ccc = cccSum / k
+        Dim xTimeTerm As Double = k * C3 / 2.0 * amp1 * amp1 * cosh2Kzd * (1.0 - amp1 * coshKzd * Math.Cos(theta)) * time
+        Dim xSum As Double = x1 + x2 + x3 + xTimeTerm
 
 
-        ssscos = aa * (1.0 - 3.0 / 8.0 * aa * aa) * du4
-        sssThe2cos2 = aa / 8.0 * (aa * aa + 6.0 * aaa) * du6
-        Dim sssSum As Double = (ssscos + sssThe2cos2) * Math.Cos(theta1)
+        z1a = amp1 * (1.0 - 3.0 / 8.0 * amp1 * amp1) * sinhKzd
+        z1b = amp1 / 8.0 * (amp1 * amp1 + 6.0 * amp2) * sinh3Kzd
+        Dim zSum As Double = (z1a + z1b) * Math.Cos(theta)
 
-        Dim jjj As Double = 1.0 / 2.0 * aaa * du5 * Math.Cos(theta2)
-        Dim mmm As Double = -3.0 / 4.0 * aa * aaa * du4
-        Dim lll As Double = aaaa * du6
-        Dim nnn As Double = 1.0 / 3.0 * (mmm + lll) * Math.Sin(theta3)
-        Dim ooo As Double = k * C3 / 2.0 * Math.Pow(aa, 3.0) * du4 * du2 * Math.Sin(theta1) * time
-        sssSum = sssSum + jjj + nnn + ooo
-        sss = sssSum / k
+        Dim z2 As Double = 1.0 / 2.0 * amp2 * sinh2Kzd * Math.Cos(theta2)
+        Dim z3a As Double = -3.0 / 4.0 * amp1 * amp2 * sinhKzd
+        Dim z3b As Double = amp3 * sinh3Kzd
+        Dim z3 As Double = 1.0 / 3.0 * (z3a + z3b) * Math.Sin(theta3)
+        Dim zTimeTerm As Double = k * C3 / 2.0 * Math.Pow(amp1, 3.0) * sinhKzd * cosh2Kzd * Math.Sin(theta) * time
+        zSum = zSum + z2 + z3 + zTimeTerm
 
-
-        Cpt.X = ccc
-        Cpt.Y = sss
+        ' Dividing by k turns the phase-scaled sums back into lengths; the results are then rounded
+        ' to Integers.
+        Cpt = New Point(xSum / k, zSum / k)
 
     End Sub
 
