@@ -45,7 +45,8 @@ Public Class Wave
         Dim sigma As Double
         Dim shallowLimit As Double
 
-        ' deepLimit and shallowLimit pick the branch by h0; the loops stop only on convergence.
+        ' deepLimit is the deep-water threshold for h0, not an iteration cap; the loops stop only on
+        ' convergence.
         deepLimit = 100
         shallowLimit = 1
         tolerance = 0.00001
@@ -63,8 +64,8 @@ Public Class Wave
             guess = Math.Sqrt(d) '初期設定
             ' 近似式が成り立つときのループ
             While (Math.Abs(du) > tolerance) 'ニュートン法　工業数学公式集 Ｐ55
-                D0 = (Math.Exp(guess) - Math.Exp(-guess)) / 2.0 '0階微分（写像）
-                D1 = (Math.Exp(guess) + Math.Exp(-guess)) / 2.0 / D0 '1階微分（写像）
+                D0 = (Math.Exp(guess) - Math.Exp(0.0 - guess)) / 2.0 '0階微分（写像）
+                D1 = (Math.Exp(guess) + Math.Exp(0.0 - guess)) / 2.0 / D0 '1階微分（写像）
                 ' Newton step for a - h0*coth(a) = 0, using the derivative 1 + h0*(coth² - 1).
                 f = guess - (guess - h0 * D1) / (1.0 + h0 * (D1 * D1 - 1.0)) 'f(k)=y=zero
                 ' Relative change; the loop ends once it is 1e-5 or less.
@@ -75,8 +76,8 @@ Public Class Wave
             ' Same iteration as the branch above, started from h0.
             guess = h0 '初期設定
             While (Math.Abs(du) > tolerance) 'ニュートン法　工業数学公式集 Ｐ55
-                D0 = (Math.Exp(guess) - Math.Exp(-guess)) / 2.0 '0階微分（写像）
-                D1 = (Math.Exp(guess) + Math.Exp(-guess)) / 2.0 / D0 '1階微分（写像）
+                D0 = (Math.Exp(guess) - Math.Exp(0.0 - guess)) / 2.0 '0階微分（写像）
+                D1 = (Math.Exp(guess) + Math.Exp(0.0 - guess)) / 2.0 / D0 '1階微分（写像）
                 f = guess - (guess - h0 * D1) / (1.0 + h0 * (D1 * D1 - 1.0)) 'f(k)=y=zero
                 du = 1.0 - f / guess       'f(k+1)
                 guess = f      'k=k+1
@@ -138,6 +139,7 @@ Public Class Wave
         ' formed.
         x = x * ratioH
         Dim a As Double '波の高さ／２
+        Dim kx As Double
         Dim halfKa As Double
         Dim halfKaSquared As Double 'halfKa*halfKa
 
@@ -153,11 +155,12 @@ Public Class Wave
 
 
         a = H / 2.0
+        kx = k * x
         wt = w * time
-        theta = k * x - wt
+        theta = kx - wt
         ' halfKa is k*a/2, the steepness factor of the higher harmonics.
         halfKa = k * a / 2.0
-        halfKaSquared = Math.Pow(halfKa, 2)
+        halfKaSquared = Math.Pow((k * a / 2.0), 2)
 
         theta2 = 2.0 * theta
         theta3 = 3.0 * theta
@@ -173,8 +176,8 @@ Public Class Wave
         ' Elevation is a*cos θ + a*(ka/2)*b2*cos 2θ + a*(ka/2)²*b3*cos 3θ; steeper waves get
         ' sharper crests and flatter troughs.
         f += a * Math.Cos(theta)
-        f += a * halfKa * b2 * Math.Cos(theta2)
-        f += a * halfKaSquared * b3 * Math.Cos(theta3)
+        f += a * halfKa * (b2) * Math.Cos(theta2)
+        f += a * halfKaSquared * (b3) * Math.Cos(theta3)
 
         ' Rounded to an Integer on assignment, so small elevations after scaling read as 0.
         retZ = f * ratioV
@@ -196,6 +199,8 @@ Public Class Wave
         Dim cosh3Kzd As Double
         Dim theta As Double
         Dim theta2, theta3 As Double
+        Dim velocityX As Integer
+        Dim velocityY As Integer
 
         ' z is measured from the still water level, so kz + kd equals k*(z + d); z = -d is the
         ' bottom.
@@ -223,15 +228,20 @@ Public Class Wave
         Dim amp3 As Double = Math.Pow(k * a, 3) * 3.0 / 64 * (11.0 - 2.0 * cosh2kd) / Math.Pow(sinhkd, 7)
 
         f = 0.0
-        f += amp1 * coshKzd * Math.Cos(theta)
+        f += (amp1) * coshKzd * Math.Cos(theta)
         f += amp2 * cosh2Kzd * Math.Cos(theta2)
         f += amp3 * cosh3Kzd * Math.Cos(theta3)
 
-        g = amp1 * sinhKzd * Math.Sin(theta) + amp2 * sinh2Kzd * Math.Sin(theta2) + amp3 * sinh3Kzd * Math.Sin(theta3)
+        g = 0.0
+        g = g + amp1 * sinhKzd * Math.Sin(theta) + amp2 * sinh2Kzd * Math.Sin(theta2) + amp3 * sinh3Kzd * Math.Sin(theta3)
 
         ' f and g are made dimensional by C3 and rounded into an Integer Point; call Newton3 first
         ' so that C3 is set.
-        Vector = New Point(f * C3, g * C3)
+        velocityX = f * C3
+        velocityY = g * C3
+
+        Vector.X = velocityX
+        Vector.Y = velocityY
 
     End Sub
 
@@ -245,6 +255,8 @@ Public Class Wave
         Dim cosh3Kzd As Double
         Dim theta As Double
         Dim theta2, theta3 As Double
+        Dim displacementX As Integer
+        Dim displacementY As Integer
         Dim z1a As Double
         Dim z1b As Double
 
@@ -281,6 +293,9 @@ Public Class Wave
         ' does not close.
         Dim xTimeTerm As Double = k * C3 / 2.0 * amp1 * amp1 * cosh2Kzd * (1.0 - amp1 * coshKzd * Math.Cos(theta)) * time
         Dim xSum As Double = x1 + x2 + x3 + xTimeTerm
+        ' Dividing by k turns the phase-scaled sum back into a length; the result is then rounded
+        ' to an Integer.
+        displacementX = xSum / k
 
 
         z1a = amp1 * (1.0 - 3.0 / 8.0 * amp1 * amp1) * sinhKzd
@@ -293,10 +308,11 @@ Public Class Wave
         Dim z3 As Double = 1.0 / 3.0 * (z3a + z3b) * Math.Sin(theta3)
         Dim zTimeTerm As Double = k * C3 / 2.0 * Math.Pow(amp1, 3.0) * sinhKzd * cosh2Kzd * Math.Sin(theta) * time
         zSum = zSum + z2 + z3 + zTimeTerm
+        displacementY = zSum / k
 
-        ' Dividing by k turns the phase-scaled sums back into lengths; the results are then rounded
-        ' to Integers.
-        Cpt = New Point(xSum / k, zSum / k)
+
+        Cpt.X = displacementX
+        Cpt.Y = displacementY
 
     End Sub
 
